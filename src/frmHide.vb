@@ -54,8 +54,6 @@ Public Class frmHide
 
                     If l2.StartsWith("05") Then
                         ms5avail = True
-                    Else
-                        ms5avail = False
                     End If
 
                 Next
@@ -92,8 +90,6 @@ Public Class frmHide
 
                     If l2.StartsWith("05") Then
                         ms5avail = True
-                    Else
-                        ms5avail = False
                     End If
 
                 Next

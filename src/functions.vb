@@ -7,7 +7,6 @@ Imports System.Reflection
 Imports System.ComponentModel
 Imports System.Diagnostics
 Imports System.Runtime.CompilerServices
-Imports System.Collections.IEnumerable
 Imports System.Configuration.ConfigurationManager
 Imports Microsoft.Win32
 Imports System.Net.NetworkInformation
@@ -222,9 +221,8 @@ Module functions
     End Function
     Function CreateShortCut(ByVal appexe As String, ByVal startup As Boolean, ByVal descr As String) As Boolean
         Dim shellobj As IWshRuntimeLibrary.WshShell
-        Dim guidq As Guid = New Guid("72C24DD5-D70A-438B-8A42-98424B88AFB8")
         Dim shortcutpath As String
-        shellobj = Activator.CreateInstance(Type.GetTypeFromCLSID(guidq))
+        shellobj = CreateObject("WScript.Shell")
         Dim pp As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonStartMenu) & "\Programs"
         If startup Then
             shortcutpath = Environment.GetFolderPath(Environment.SpecialFolder.Startup) & "\" & "PelreRo Utilities Manager.lnk"
