@@ -200,7 +200,7 @@ Public Class frmUpdChk
                         'PelreRo program
                         it = paths(0) & offlinestat(CInt(files(6, i))).name
                         Directory.Delete(it, True)
-                        shortcut = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonStartMenu) & "\PelreRo Utilities\" & offlinestat(CInt(files(6, i))).descr & ".lnk"
+                        shortcut = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonStartMenu) & "\Programs\PelreRo Software\" & offlinestat(CInt(files(6, i))).descr & ".lnk"
                         File.Delete(shortcut)
                     Case 1
                         'MS8 macros
@@ -227,7 +227,7 @@ Public Class frmUpdChk
         Next
 
         'update status file
-        updatestatfile(onlinestat, offlinestat, True, statusfile, s, s2)
+        updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, s2, s2)
         DGV.RowCount = 0
         DGV.Rows.Clear()
         Dim h As Integer
@@ -278,7 +278,7 @@ Public Class frmUpdChk
                         Dim MyClient As New WebClient()
 
                         ' Define a Stream object to download from source.  
-                        Dim myStream As System.IO.Stream = MyClient.OpenRead(url)
+                        Using myStream As System.IO.Stream = MyClient.OpenRead(url)
 
                         ' Use a BinaryReader to read   
                         ' from source stream.  
@@ -299,6 +299,7 @@ Public Class frmUpdChk
 
                         ' Close source stream reader object.  
                         reader.Close()
+                        End Using
 
                     End Using
                     adownloaded = True
@@ -334,7 +335,7 @@ Public Class frmUpdChk
                         Dim processstartinfo1 As New ProcessStartInfo
                         Dim process1 As New Process
                         processstartinfo1.FileName = paths(9) & "7za.exe"
-                        processstartinfo1.Arguments = "x " & Chr(34) & zipout & Chr(34) & " -aoa -o" & Chr(34) & pathinst & Chr(34)
+                        processstartinfo1.Arguments = "x " & Chr(34) & zipout & Chr(34) & " -aoa -o" & Chr(34) & pathinst & "." & Chr(34)
                         processstartinfo1.CreateNoWindow = True
                         process1.StartInfo = processstartinfo1
                         process1.Start()
@@ -346,7 +347,6 @@ Public Class frmUpdChk
 
                         'remove zip file
                         File.Delete(zipout)
-                    End If
                     'reload status
                     'check if the version are correctly updated
                     newver = onlinestat(i + 1).version
@@ -372,6 +372,7 @@ Public Class frmUpdChk
                         offlinestat(i + 1).installed = True
                         offlinestat(i + 1).version = onlinestat(i + 1).version
                         offlinestat(i + 1).path = onlinestat(i + 1).path
+                    End If
                     End If
 
                 Else
@@ -458,7 +459,7 @@ Public Class frmUpdChk
                     Dim processstartinfo1 As New ProcessStartInfo
                     Dim process1 As New Process
                     processstartinfo1.FileName = paths(9) & "7za.exe"
-                    processstartinfo1.Arguments = "x " & Chr(34) & file_ & Chr(34) & " -aoa -o" & Chr(34) & pathinst & Chr(34)
+                    processstartinfo1.Arguments = "x " & Chr(34) & file_ & Chr(34) & " -aoa -o" & Chr(34) & pathinst & "." & Chr(34)
                     processstartinfo1.CreateNoWindow = True
                     process1.StartInfo = processstartinfo1
                     process1.Start()
@@ -469,12 +470,13 @@ Public Class frmUpdChk
                         CreateShortCut(pathinst & offlinestat(index).name & ".exe", False, offlinestat(index).descr)
                     End If
 
-                End If
                 'reload status
                 newvers = GetFileInfo(paths(0) & offlinestat(index).name & "\" & offlinestat(index).name & ".exe")
                 offlinestat(index).installed = True
                 offlinestat(index).version = newvers
+                updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, s2, s2)
                 MessageBox.Show("The selected utility are successfully updated.", "Update", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                End If
             Else
                 MessageBox.Show("The selected ZIP are not recognised as a known utility.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If

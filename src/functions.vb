@@ -66,6 +66,7 @@ Module functions
                 b = b + 1
                 ReDim Preserve onlinestat(b)
             Loop Until templine = "" Or s.EndOfStream = True
+            ores.Close()
         Catch ex As Exception
             onlineavail = False
             MessageBox.Show("Unable to download content", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -201,7 +202,7 @@ Module functions
         tmprow(2) = offlinestat(r).descr
         tmprow(4) = "Not Available" 'online version
         tmprow(5) = "0"
-        tmprow(6) = CStr(offlinestat(r).sn)
+        tmprow(6) = CStr(r)
 
         If offlinestat(r).installed = True Then
             tmprow(3) = offlinestat(r).version

@@ -1,5 +1,4 @@
 Imports System.IO.Compression
-Imports System.Net.Sockets
 Imports System.Threading
 
 ''' <summary>
@@ -27,12 +26,11 @@ Friend Module Machine
         If port = 0 Then
             ' before the program's first look at the registry or the network
             Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Registry)
-            Dim free As New TcpListener(Net.IPAddress.Loopback, 0)
+            Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
             free.Start()
             port = CType(free.LocalEndpoint, Net.IPEndPoint).Port
             free.Stop()
             Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & port)
-            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() StopServer()
         End If
         For Each folder In {Data, StartMenu, Workspace, Served, Keys}
             If Directory.Exists(folder) Then Directory.Delete(folder, True)
@@ -58,10 +56,13 @@ Friend Module Machine
             server = Process.Start(New ProcessStartInfo("mono", $"""{Here}UpdateServer.exe"" ""{Served}"" {port}") With {.UseShellExecute = False})
             Do Until server.HasExited OrElse Now > limit
                 Try
-                    Using New TcpClient("127.0.0.1", port)
+                    Using probe As New Net.WebClient With {.Proxy = New Net.WebProxy("127.0.0.1", port)}
+                        probe.DownloadString("http://probe.example/")
                     End Using
-                    Return
-                Catch ex As SocketException
+                Catch ex As Net.WebException When TypeOf ex.Response Is Net.HttpWebResponse
+                    ex.Response.Dispose() ' else its connection stays taken
+                    Return ' it answers
+                Catch ex As Net.WebException
                     Thread.Sleep(200)
                 End Try
             Loop
@@ -124,6 +125,20 @@ Friend Module Machine
         Return exe
     End Function
 End Module
+
+''' <summary>The tests share the one machine, one at a time; the update server stops after the last.</summary>
+<CollectionDefinition("machine")>
+Public Class MachineCollection
+    Implements ICollectionFixture(Of ServerStop)
+End Class
+
+Public Class ServerStop
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Machine.StopServer()
+    End Sub
+End Class
 
 ''' <summary>
 ''' This assembly stands for an installed program or the manager's setup: started, it notes beside itself the

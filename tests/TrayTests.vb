@@ -1,8 +1,7 @@
 Imports UtilitiesManager
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>Start, the tray menu and Exit, through frmHide as the program creates it.</summary>
+<Collection("machine")>
 Public Class TrayTests
 
     ''' <summary>Starts the program's main form, as My.Application does.</summary>

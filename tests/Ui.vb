@@ -61,14 +61,25 @@ Friend Module Ui
                 Dialogs.Add(f.Text & ": " & text)
                 Dim answer As Action(Of Form) = If(answers.Count > 0, answers.Dequeue(), Sub(d) d.Close())
                 ' posted, so that the dialogs this answer opens are found too
-                f.BeginInvoke(New Action(Sub() Guard(Sub() answer(f))))
+                f.BeginInvoke(New Action(Sub()
+                                             Guard(Sub() answer(f))
+                                             If failure IsNot Nothing Then f.Close() ' so that the test ends
+                                         End Sub))
             End If
         Next
     End Sub
 
     ''' <summary>Clicks the button of a dialog (such as a message box) that shows this text.</summary>
     Sub Click(dialog As Form, text As String)
-        Controls(dialog).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = text).PerformClick()
+        Dim button As Button = Controls(dialog).OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = text)
+        Assert.True(button IsNot Nothing, "no " & text & " in " & String.Join(" / ", Dialogs))
+        button.PerformClick()
+    End Sub
+
+    ''' <summary>Answers a file dialog with this file, as a user types it and presses Open.</summary>
+    Sub Choose(dialog As Form, file As String)
+        Controls(dialog).OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+        Click(dialog, "Open")
     End Sub
 
     ''' <summary>Clicks a menu item as the user does: the menu raises ItemClicked (PerformClick doesn't under Mono).</summary>
@@ -84,7 +95,7 @@ Friend Module Ui
     Sub WaitFor(condition As Func(Of Boolean))
         Dim limit As Date = Now.AddSeconds(90)
         Do Until condition()
-            Assert.True(Now < limit, "timed out")
+            Assert.True(Now < limit, "timed out; dialogs: " & String.Join(" / ", Dialogs))
             Application.DoEvents()
             Thread.Sleep(20)
         Loop
