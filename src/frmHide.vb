@@ -278,5 +278,15 @@ Public Class frmHide
 
     Private Sub updtimer_Tick(sender As System.Object, e As System.EventArgs) Handles updtimer.Tick
         updtimer.Enabled = False
+        Dim onlinestat(0) As appver
+        Dim onlineavail As Boolean
+        Dim s As Integer = readonstat(onlinestat, linkstat, onlineavail)
+        For i As Integer = 0 To Math.Min(s, s2) - 1
+            If onlinestat(i).version <> offlinestat(i).version And (i = 0 Or offlinestat(i).installed) Then
+                NotifyIcon1.BalloonTipText = "New versions are available: use Check for Updates..."
+                NotifyIcon1.ShowBalloonTip(10000)
+                Exit For
+            End If
+        Next
     End Sub
 End Class

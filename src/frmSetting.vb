@@ -23,7 +23,5 @@ Public Class frmSetting
     Private Sub frmSetting_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         CBautostart.Checked = CB1
         CBautoupdate.Checked = CB2
-        ' Locked: the user cannot change CB2.
-        CBautoupdate.Enabled = False
     End Sub
 End Class

@@ -63,6 +63,7 @@ Friend Module Ui
                 ' posted, so that the dialogs this answer opens are found too
                 f.BeginInvoke(New Action(Sub()
                                              Guard(Sub() answer(f))
+                                             handled.Remove(f) ' answered: shown again, it is a new dialog
                                              If failure IsNot Nothing Then f.Close() ' so that the test ends
                                          End Sub))
             End If
