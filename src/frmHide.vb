@@ -245,6 +245,7 @@ Public Class frmHide
                 End If
 
             Case "exit"
+                NotifyIcon1.Dispose() ' Mono's NotifyIcon ignores its container: else its finalizer hangs the exit
                 Me.Close()
 
             Case Else

@@ -192,7 +192,7 @@ Public Class frmUpdChk
         Next
 
         For i = 0 To rownow - 1
-            If files(0, i) = "1" Then
+            If CBool(files(0, i)) Then
                 'remove files
 
                 Select Case offlinestat(CInt(files(6, i))).path       'check path
@@ -263,7 +263,7 @@ Public Class frmUpdChk
 
         For i = 0 To rownow - 1
             'file extraction
-            If files(0, i) = "1" Then
+            If CBool(files(0, i)) Then
                 url = "http://downloads.example/devtools/downloads/" & onlinestat(i + 1).name & ".zip"
                 zipout = paths(0) & onlinestat(i + 1).name & ".zip"         'Destination file
 

@@ -14,6 +14,8 @@ dotnet build "$top/stubs/UpdateServer" -o "$run/bin" -nologo -v q
 cp "$top/stubs/7za.exe" "$prog/"
 mkdir -p "/usr/share/PelreRo Software" "/Programs/PelreRo Software" "$serve" \
     "$run/workspace/System/Macros" "$run/workspace/System/Vba"
+list="$serve/updates.example/devtools/update/status.csv"   # the installer leaves the list of its day
+[ -f "/usr/share/PelreRo Software/status.csv" ] || [ ! -f "$list" ] || cp "$list" "/usr/share/PelreRo Software/"
 rm -rf "$run/registry"
 cp -r "$top/stubs/microstation" "$run/registry"
 sed -i "s|@WORKSPACE@|$run/workspace|" "$run"/registry/LocalMachine/software/wow6432node/bentley/microstation/*/values.xml

@@ -69,8 +69,11 @@ Public Class TrayTests
         Machine.Fresh()
         Ui.Run(Sub()
                    Dim hide As frmHide = Start()
+                   Dim trayIconGone As Boolean
+                   AddHandler hide.NotifyIcon1.Disposed, Sub() trayIconGone = True
                    Ui.Click(hide.ContextMenuStrip1, "exit")
                    Assert.True(hide.IsDisposed)
+                   Assert.True(trayIconGone)
                End Sub)
     End Sub
 End Class

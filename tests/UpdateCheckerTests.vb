@@ -1,4 +1,5 @@
 Imports System.Drawing
+Imports System.Reflection
 Imports UtilitiesManager
 
 ''' <summary>The Update Checker, opened from the tray menu as the program joins it, against the update server's stand-in.</summary>
@@ -25,10 +26,15 @@ Public Class UpdateCheckerTests
         Return checker.DGV.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(2).Value) & "|" & CStr(r.Cells(3).Value) & "|" & CStr(r.Cells(4).Value)).ToArray()
     End Function
 
+    ''' <summary>Ticks the rows of these titles as the user does: a click on the box, then on another cell, which commits it.</summary>
     Private Shared Sub Tick(checker As frmUpdChk, ParamArray titles() As String)
         For Each row As DataGridViewRow In checker.DGV.Rows
-            If titles.Contains(CStr(row.Cells(2).Value)) Then row.Cells(0).Value = "1"
+            If titles.Contains(CStr(row.Cells(2).Value)) Then
+                checker.DGV.CurrentCell = row.Cells(0)
+                GetType(DataGridViewCell).GetMethod("OnContentClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(row.Cells(0), {New DataGridViewCellEventArgs(0, row.Index)})
+            End If
         Next
+        checker.DGV.CurrentCell = checker.DGV.Rows(0).Cells(2)
     End Sub
 
     <Fact>
