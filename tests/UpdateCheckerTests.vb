@@ -73,7 +73,7 @@ Public Class UpdateCheckerTests
                                             "2002,Notes,1.1,0,0,0,Notes Tool",
                                             "6001,Mac8,1.1,-1,1,-1,V8 Macro"}, Machine.StatusNow())
                               Assert.Equal({"Calculator Tool|1.0|1.0", "Notes Tool|Not Installed|1.1", "V8 Macro|1.0|1.1"}, Rows(u))
-                              Dim unused As Object = u.DGV.Rows(0).Cells(2).FormattedValue
+                              Dim unused As Object = u.DGV.Rows(0).Cells(2).FormattedValue ' formatting a cell raises CellFormatting, which colours the rows
                               Assert.Equal({Color.FromArgb(128, 255, 128), Color.FromArgb(255, 255, 128), Color.FromArgb(190, 190, 190)},
                                            u.DGV.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.DefaultCellStyle.BackColor))
                               Assert.Equal("Updating...", u.Lstat.Text)
