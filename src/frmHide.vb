@@ -40,6 +40,7 @@ Public Class frmHide
                     If l2.StartsWith("{") Then
                         Dim mskey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Wow6432Node\\Bentley\\Microstation\\" & l2)
                         workspaces8 = mskey.GetValue("WorkspacePath")
+                        mskey.Dispose()
                     End If
 
                 Next
@@ -76,6 +77,7 @@ Public Class frmHide
                     If l2.StartsWith("{") Then
                         Dim mskey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Bentley\\Microstation\\" & l2)
                         workspaces8 = mskey.GetValue("WorkspacePath")
+                        mskey.Dispose()
                     End If
 
                 Next

@@ -106,7 +106,7 @@ Public Class frmUpdChk
                 Dim filename, url As String
                 If MessageBox.Show("A new version of Utilities Manager are available." + vbCrLf + "Do you want to install?", "Update", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                     url = "http://downloads.example/devtools/downloads/"
-                    filename = homepath & "PelreRo_UtilitiesManager_setup_" & onlinestat(0).version & ".exe"
+                    filename = homepath & "\PelreRo_UtilitiesManager_setup_" & onlinestat(0).version & ".exe"
                     url = url & "PelreRo_UtilitiesManager_setup_" & onlinestat(0).version & ".exe"
                     Lstat.Text = "Downloading the update..."
                     If downloadapp(url, filename) = True Then
@@ -154,6 +154,7 @@ Public Class frmUpdChk
         Dim templist(6) As String
 
         DGV.Enabled = False
+        BTupd.Enabled = False
         Lstat.Text = "Applying the updates..."
         BgDownload.RunWorkerAsync()
 
@@ -365,14 +366,14 @@ Public Class frmUpdChk
                             Else
                                 newNum = w
                             End If
-                            offlinestat(i + 1).version = newNum
+                            offlinestat(i + 1).version = If(i2 = 0, newNum, offlinestat(i + 1).version & "." & newNum)
                             i2 += 1
-                        Loop Until i2 > 3
+                        Loop Until i2 > 3 Or i1 = 0
                     Else
-                        offlinestat(i + 1).installed = True
                         offlinestat(i + 1).version = onlinestat(i + 1).version
-                        offlinestat(i + 1).path = onlinestat(i + 1).path
                     End If
+                    offlinestat(i + 1).installed = True
+                    offlinestat(i + 1).path = onlinestat(i + 1).path
                     End If
 
                 Else
@@ -421,6 +422,7 @@ Public Class frmUpdChk
         Next
 
         DGV.Enabled = True
+        BTupd.Enabled = True
         Lstat.Text = "Update done!"
 
 

@@ -32,7 +32,7 @@ Module functions
         b = 0
         Try
             Dim reqstat As WebRequest = WebRequest.Create(onlinelink)
-            Dim ores As WebResponse = reqstat.GetResponse()
+            Using ores As WebResponse = reqstat.GetResponse()
             sd = ores.GetResponseStream()
             s = New StreamReader(sd)
             Do
@@ -65,9 +65,10 @@ Module functions
                 Next
                 b = b + 1
                 ReDim Preserve onlinestat(b)
-            Loop Until templine = "" Or s.EndOfStream = True
-            ores.Close()
+            Loop Until s.EndOfStream = True
+            End Using
         Catch ex As Exception
+            b = 0
             onlineavail = False
             MessageBox.Show("Unable to download content", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -126,7 +127,7 @@ Module functions
                 Next
                 b = b + 1
                 ReDim Preserve offlinestat(b)
-            Loop Until templine = "" Or n.EndOfStream = True
+            Loop Until n.EndOfStream = True
         End Using
 
 
@@ -254,13 +255,14 @@ Module functions
             Dim fstr As New FileStream(appfile, FileMode.Create)
             Using bw As New BinaryWriter(fstr)
                 Dim client = New WebClient
-                Dim strm = client.OpenRead(applink)
+                Using strm = client.OpenRead(applink)
                 Dim br = New BinaryReader(strm)
                 While br.PeekChar <= -1
                     bw.Write(br.ReadByte())
                 End While
                 strm.Close()
                 br.Close()
+                End Using
             End Using
             downloadapp = True
             fstr.Dispose()

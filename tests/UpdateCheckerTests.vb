@@ -64,7 +64,7 @@ Public Class UpdateCheckerTests
                             "2002,Notes,1.1,0,0,0,Notes Tool",
                             "6001,Mac8,1.1,0,1,-1,V8 Macro")
         Dim served As String = Machine.ServeDownload("PelreRo_UtilitiesManager_setup_2.0.0.exe", Utility.Self)
-        Dim setup As String = Machine.Data & "PelreRo_UtilitiesManager_setup_2.0.0.exe" ' where the program puts it
+        Dim setup As String = Machine.Data & "/PelreRo_UtilitiesManager_setup_2.0.0.exe"
         File.Delete(setup & ".ran")
         OpenUpdateChecker(Sub(u)
                               u.BTcheck.PerformClick()
@@ -103,7 +103,7 @@ Public Class UpdateCheckerTests
 
     Private Shared Sub ServeNotesAndMac8()
         Machine.Status(Installed(0), Installed(1), "2002,Notes,0,0,0,0,Notes Tool", "6001,Mac8,0,0,1,0,V8 Macro")
-        Machine.ServeStatus(Installed(0), Installed(1), "2002,Notes,2.5.0,0,0,0,Notes Tool", "6001,Mac8,1.1,0,1,0,V8 Macro")
+        Machine.ServeStatus(Installed(0), Installed(1), "2002,Notes,2.4,0,0,0,Notes Tool", "6001,Mac8,1.1,0,1,0,V8 Macro")
         Machine.ServeDownload("Notes.zip", Machine.Zip("Notes", "Notes.exe"))
         Machine.ServeDownload("Mac8.zip", Machine.Zip("Mac8", "Mac8.mvba"))
     End Sub
@@ -117,14 +117,16 @@ Public Class UpdateCheckerTests
                                   u.BTcheck.PerformClick()
                                   Tick(u, "Notes Tool", "V8 Macro")
                                   u.BTupd.PerformClick()
+                                  u.BTupd.PerformClick() ' a second click while the first works
                                   Ui.WaitFor(Function() u.Lstat.Text = "Update done!")
+                                  Assert.True(u.BTupd.Enabled)
                               Next
                               Assert.True(File.Exists(Machine.Data & "/Notes/Notes.exe"))
                               Assert.Equal("/usr/share\PelreRo Software\Notes\Notes.exe", File.ReadAllLines(Machine.StartMenu & "/Notes Tool.lnk")(0))
                               Assert.Equal("macro", File.ReadAllText(Machine.Workspace & "/System/Macros/Mac8.mvba"))
                               Assert.Empty(Directory.GetFiles(Machine.Data, "*.zip"))
-                              Assert.Equal({"2002,Notes,2.5.0,-1,0,0,Notes Tool", "6001,Mac8,1.1,-1,1,0,V8 Macro"}, Machine.StatusNow().Skip(2))
-                              Assert.Equal({"Calculator Tool|1.0|1.0", "Notes Tool|2.5.0|2.5.0", "V8 Macro|1.1|1.1"}, Rows(u))
+                              Assert.Equal({"2002,Notes,2.4,-1,0,0,Notes Tool", "6001,Mac8,1.1,-1,1,0,V8 Macro"}, Machine.StatusNow().Skip(2))
+                              Assert.Equal({"Calculator Tool|1.0|1.0", "Notes Tool|2.5.0|2.4", "V8 Macro|1.1|1.1"}, Rows(u))
                               u.BTOK.PerformClick()
                           End Sub)
     End Sub
@@ -181,15 +183,19 @@ Public Class UpdateCheckerTests
     End Sub
 
     <Fact>
-    Sub UpdateFromFileRefusesAnUnknownZip()
-        Machine.Fresh()
+    Sub UpdateFromFileRefusesAnUnknownZipAndAMacroWithoutMicroStation()
+        Machine.Fresh(microstation:=False)
         Machine.Status(Installed)
         Dim zip As String = Machine.Zip("Other", "Other.exe")
+        Dim macro As String = Machine.Zip("Mac8", "Mac8.mvba")
         OpenUpdateChecker(Sub(u)
                               u.BToffline.PerformClick()
+                              u.BToffline.PerformClick()
                               u.BTOK.PerformClick()
-                          End Sub, Sub(dialog) Ui.Choose(dialog, zip), Sub(box) Ui.Click(box, "OK"))
+                          End Sub, Sub(dialog) Ui.Choose(dialog, zip), Sub(box) Ui.Click(box, "OK"),
+                          Sub(dialog) Ui.Choose(dialog, macro), Sub(box) Ui.Click(box, "OK"))
         Assert.Equal("Error: The selected ZIP are not recognised as a known utility.", Ui.Dialogs(2))
+        Assert.Equal("Update Error: Microstation v8 not available." & vbCrLf & "Installation aborted.", Ui.Dialogs(4))
         Assert.Empty(Directory.GetDirectories(Machine.Data))
         Assert.Equal(Installed, Machine.StatusNow())
     End Sub
