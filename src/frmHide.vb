@@ -262,7 +262,6 @@ Public Class frmHide
 
     Sub loadappmenu()
         s2 = 0
-        Dim i As Integer = 0
         ContextMenuStrip1.Items.Clear()
         s2 = readoffstat(offlinestat, statusfile)
 
@@ -273,7 +272,6 @@ Public Class frmHide
                     currentapp.Name = offlinestat(i2).name
                     currentapp.Text = offlinestat(i2).descr
                     ContextMenuStrip1.Items.Add(currentapp)
-                    i = i + 1
                 End If
             End If
         Next

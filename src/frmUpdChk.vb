@@ -147,12 +147,6 @@ Public Class frmUpdChk
     End Sub
 
     Private Sub BTupd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTupd.Click
-        Dim files(6, 99) As String
-        Dim rownow As Integer = DGV.Rows.Count
-        Dim i As Integer
-        Dim pathinst As String
-        Dim templist(6) As String
-
         DGV.Enabled = False
         BTupd.Enabled = False
         Lstat.Text = "Applying the updates..."
@@ -206,7 +200,6 @@ Public Class frmUpdChk
                     Case 1
                         'MS8 macros
                         Dim dinfo8 As DirectoryInfo = New DirectoryInfo(paths(1))
-                        it = paths(0) & offlinestat(CInt(files(6, i))).name
                         Dim files8() As FileInfo = dinfo8.GetFiles(offlinestat(CInt(files(6, i))).name & "*.*")
                         Dim foundfiles8 As FileInfo
                         For Each foundfiles8 In files8
@@ -216,7 +209,6 @@ Public Class frmUpdChk
                     Case 2
                         'MS5 macros
                         Dim dinfo5 As DirectoryInfo = New DirectoryInfo(paths(2))
-                        it = paths(0) & offlinestat(CInt(files(6, i))).name
                         Dim files5() As FileInfo = dinfo5.GetFiles(offlinestat(CInt(files(6, i))).name & "*.*")
                         Dim foundfiles5 As FileInfo
                         For Each foundfiles5 In files5
@@ -249,7 +241,6 @@ Public Class frmUpdChk
         Dim files(6, 99) As String
         Dim rownow As Integer = DGV.Rows.Count
         Dim i As Integer
-        Dim templist(6) As String
         Dim newver, oldver As String
 
         For i = 0 To rownow - 1
@@ -429,7 +420,7 @@ Public Class frmUpdChk
     End Sub
 
     Private Sub BToffline_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BToffline.Click
-        Dim file_, file2, zipout As String
+        Dim file_, file2 As String
         Dim index As Integer
         Dim appexists As Boolean = False
 

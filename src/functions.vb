@@ -26,7 +26,6 @@ Module functions
         Dim t As Integer
         Dim templine As String
         Dim tempst As String
-        Dim onlineline(5) As String
         Dim s As StreamReader
         Dim sd As Stream
         b = 0
@@ -150,7 +149,6 @@ Module functions
     Function updatestatfile(ByVal onlinestat() As appver, ByVal offlinestat() As appver, ByVal onlineavail As Boolean, ByVal offlinelink As String, ByVal s As Integer, ByVal s2 As Integer) As Boolean
         Dim tempFile As String
         Dim tempstat As String = ",0"
-        Dim tempinst As String
         Dim i As Integer
         Dim j As Integer
         Using s1 As StreamWriter = New StreamWriter(offlinelink, False)
