@@ -1,4 +1,3 @@
-Imports System.ComponentModel
 Imports System.IO
 Imports System.Net
 

@@ -1,15 +1,5 @@
-Imports System
 Imports System.IO
 Imports System.Net
-Imports IWshRuntimeLibrary
-Imports System.Runtime.InteropServices
-Imports System.Reflection
-Imports System.ComponentModel
-Imports System.Diagnostics
-Imports System.Runtime.CompilerServices
-Imports System.Configuration.ConfigurationManager
-Imports Microsoft.Win32
-Imports System.Net.NetworkInformation
 Module functions
 
     ''' <summary>
