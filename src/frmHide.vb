@@ -19,7 +19,7 @@ Public Class frmHide
     Public offlinestat(0) As appver
     Public s2 As Integer = 0
 
-    Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmHide_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
 
         Me.Icon = My.Resources.MoonStar1
@@ -35,10 +35,10 @@ Public Class frmHide
             If key IsNot Nothing Then
 
                 ms8avail = True
-                For Each l2 In key.GetSubKeyNames()
+                For Each subkeyname In key.GetSubKeyNames()
 
-                    If l2.StartsWith("{") Then
-                        Dim mskey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Wow6432Node\\Bentley\\Microstation\\" & l2)
+                    If subkeyname.StartsWith("{") Then
+                        Dim mskey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Wow6432Node\\Bentley\\Microstation\\" & subkeyname)
                         workspaces8 = mskey.GetValue("WorkspacePath")
                         mskey.Dispose()
                     End If
@@ -51,9 +51,9 @@ Public Class frmHide
             If key IsNot Nothing Then key.Dispose()
             Dim key2 As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Wow6432Node\\Bentley\\Microstation")
             If key2 IsNot Nothing Then
-                For Each l2 In key2.GetSubKeyNames()
+                For Each subkeyname In key2.GetSubKeyNames()
 
-                    If l2.StartsWith("05") Then
+                    If subkeyname.StartsWith("05") Then
                         ms5avail = True
                     End If
 
@@ -72,10 +72,10 @@ Public Class frmHide
             If key IsNot Nothing Then
 
                 ms8avail = True
-                For Each l2 In key.GetSubKeyNames()
+                For Each subkeyname In key.GetSubKeyNames()
 
-                    If l2.StartsWith("{") Then
-                        Dim mskey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Bentley\\Microstation\\" & l2)
+                    If subkeyname.StartsWith("{") Then
+                        Dim mskey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Bentley\\Microstation\\" & subkeyname)
                         workspaces8 = mskey.GetValue("WorkspacePath")
                         mskey.Dispose()
                     End If
@@ -88,9 +88,9 @@ Public Class frmHide
             If key IsNot Nothing Then key.Dispose()
             Dim key2 As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Bentley\\Microstation")
             If key2 IsNot Nothing Then
-                For Each l2 In key2.GetSubKeyNames()
+                For Each subkeyname In key2.GetSubKeyNames()
 
-                    If l2.StartsWith("05") Then
+                    If subkeyname.StartsWith("05") Then
                         ms5avail = True
                     End If
 
@@ -165,20 +165,20 @@ Public Class frmHide
 
         Dim pri As ProcessStartInfo = New ProcessStartInfo
         Dim prp As Process = New Process
-        Dim cilick As String = e.ClickedItem.Name
+        Dim clicked As String = e.ClickedItem.Name
 
-        Select Case cilick
+        Select Case clicked
             Case "sep1"
                 'nothing on purpose
             Case "set"
 
-                frmSetting.CB1 = autorun
-                frmSetting.CB2 = autoupdate
+                frmSetting.autorun = autorun
+                frmSetting.autoupdate = autoupdate
 
                 If (frmSetting.ShowDialog = Windows.Forms.DialogResult.OK) Then
 
-                    autorun = frmSetting.CB1
-                    autoupdate = frmSetting.CB2
+                    autorun = frmSetting.autorun
+                    autoupdate = frmSetting.autoupdate
 
                     'write settings
                     Using sw As New IO.StreamWriter(settingfile, False)
@@ -265,12 +265,12 @@ Public Class frmHide
         ContextMenuStrip1.Items.Clear()
         s2 = readoffstat(offlinestat, statusfile)
 
-        For i2 As Integer = 1 To (s2 - 1)
-            If offlinestat(i2).installed Then
-                If (offlinestat(i2).path = 0) Then
+        For i As Integer = 1 To (s2 - 1)
+            If offlinestat(i).installed Then
+                If (offlinestat(i).path = 0) Then
                     Dim currentapp As ToolStripMenuItem = New ToolStripMenuItem
-                    currentapp.Name = offlinestat(i2).name
-                    currentapp.Text = offlinestat(i2).descr
+                    currentapp.Name = offlinestat(i).name
+                    currentapp.Text = offlinestat(i).descr
                     ContextMenuStrip1.Items.Add(currentapp)
                 End If
             End If

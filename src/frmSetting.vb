@@ -4,13 +4,13 @@ Public Class frmSetting
     ''' Set these before showing; Load copies them in, and only OK writes back, so Cancel keeps
     ''' them.
     ''' </summary>
-    Public CB1 As Boolean
-    Public CB2 As Boolean
+    Public autorun As Boolean
+    Public autoupdate As Boolean
 
 
     Private Sub OK_Button_Click(sender As System.Object, e As System.EventArgs) Handles OK_Button.Click
-        CB1 = CBautostart.Checked
-        CB2 = CBautoupdate.Checked
+        autorun = CBautostart.Checked
+        autoupdate = CBautoupdate.Checked
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
@@ -21,7 +21,7 @@ Public Class frmSetting
     End Sub
 
     Private Sub frmSetting_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
-        CBautostart.Checked = CB1
-        CBautoupdate.Checked = CB2
+        CBautostart.Checked = autorun
+        CBautoupdate.Checked = autoupdate
     End Sub
 End Class

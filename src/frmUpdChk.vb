@@ -116,11 +116,11 @@ Public Class frmUpdChk
                         processstartinfo1.ErrorDialog = True
                         process1.StartInfo = processstartinfo1
                         process1.Start()
-                        Dim untilprocess() As Process
-                        untilprocess = Process.GetProcessesByName("UtilitiesManager")
-                        Dim s2 As Process
-                        For Each s2 In untilprocess
-                            s2.Kill()
+                        Dim managerprocesses() As Process
+                        managerprocesses = Process.GetProcessesByName("UtilitiesManager")
+                        Dim oneProcess As Process
+                        For Each oneProcess In managerprocesses
+                            oneProcess.Kill()
                         Next
                         process1.WaitForExit()
 
@@ -169,7 +169,7 @@ Public Class frmUpdChk
     End Sub
 
     Private Sub BTremove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTremove.Click
-        Dim it, shortcut As String
+        Dim appfolder, shortcut As String
         Dim files(6, 99) As String
         Dim rownow As Integer = DGV.Rows.Count
         Dim i As Integer
@@ -192,8 +192,8 @@ Public Class frmUpdChk
                 Select Case offlinestat(CInt(files(6, i))).path       'check path
                     Case 0
                         'PelreRo program
-                        it = paths(0) & offlinestat(CInt(files(6, i))).name
-                        Directory.Delete(it, True)
+                        appfolder = paths(0) & offlinestat(CInt(files(6, i))).name
+                        Directory.Delete(appfolder, True)
                         shortcut = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonStartMenu) & "\Programs\PelreRo Software\" & offlinestat(CInt(files(6, i))).descr & ".lnk"
                         File.Delete(shortcut)
                     Case 1
@@ -240,7 +240,7 @@ Public Class frmUpdChk
         Dim files(6, 99) As String
         Dim rownow As Integer = DGV.Rows.Count
         Dim i As Integer
-        Dim newver, oldver As String
+        Dim newver, filever As String
 
         For i = 0 To rownow - 1
             files(0, i) = DGV.Rows(i).Cells(0).Value.ToString
@@ -341,10 +341,10 @@ Public Class frmUpdChk
                     'reload status
                     'check if the version are correctly updated
                     newver = onlinestat(i + 1).version
-                    oldver = GetFileInfo(paths(0) & offlinestat(i + 1).name & "\" & offlinestat(i + 1).name & ".exe")
+                    filever = GetFileInfo(paths(0) & offlinestat(i + 1).name & "\" & offlinestat(i + 1).name & ".exe")
 
-                    If newver <> oldver And oldver <> "Error" Then
-                        Dim w As String = oldver
+                    If newver <> filever And filever <> "Error" Then
+                        Dim w As String = filever
                         Dim i2, i1 As Integer
                         i2 = 0
                         Do
@@ -376,22 +376,22 @@ Public Class frmUpdChk
     End Sub
 
     Private Sub BgDownload_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BgDownload.RunWorkerCompleted
-        Dim oldversion As Integer
-        Dim newver, oldver As String
+        Dim i As Integer
+        Dim newver, filever As String
         Dim h As Integer
         Dim templist(6) As String
 
         'reload status
         'check if the version are correctly updated
-        For oldversion = 0 To s2 - 1
-            With offlinestat(oldversion)
+        For i = 0 To s2 - 1
+            With offlinestat(i)
                 If .path = 0 Then
                     If IO.Directory.Exists(paths(0) & .name) Then
                         newver = .version
-                        oldver = GetFileInfo(paths(0) & offlinestat(oldversion).name & "\" & offlinestat(oldversion).name & ".exe")
+                        filever = GetFileInfo(paths(0) & offlinestat(i).name & "\" & offlinestat(i).name & ".exe")
 
-                        If newver <> oldver And oldver <> "Error" Then
-                            offlinestat(oldversion).version = oldver
+                        If newver <> filever And filever <> "Error" Then
+                            offlinestat(i).version = filever
                         End If
                     End If
                 End If
@@ -419,17 +419,17 @@ Public Class frmUpdChk
     End Sub
 
     Private Sub BToffline_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BToffline.Click
-        Dim file_, file2 As String
+        Dim zipfile, utilityname As String
         Dim index As Integer
         Dim appexists As Boolean = False
 
         If OpenZip.ShowDialog = Windows.Forms.DialogResult.OK Then
 
-            file_ = OpenZip.FileName
+            zipfile = OpenZip.FileName
 
-            file2 = Strings.Left(OpenZip.SafeFileName, Len(OpenZip.SafeFileName) - 4)
+            utilityname = Strings.Left(OpenZip.SafeFileName, Len(OpenZip.SafeFileName) - 4)
             For index = 0 To s2
-                If offlinestat(index).name = file2 Then
+                If offlinestat(index).name = utilityname Then
                     appexists = True
                     Exit For
                 Else
@@ -451,7 +451,7 @@ Public Class frmUpdChk
                     Dim processstartinfo1 As New ProcessStartInfo
                     Dim process1 As New Process
                     processstartinfo1.FileName = paths(9) & "7za.exe"
-                    processstartinfo1.Arguments = "x " & Chr(34) & file_ & Chr(34) & " -aoa -o" & Chr(34) & pathinst & "." & Chr(34)
+                    processstartinfo1.Arguments = "x " & Chr(34) & zipfile & Chr(34) & " -aoa -o" & Chr(34) & pathinst & "." & Chr(34)
                     processstartinfo1.CreateNoWindow = True
                     process1.StartInfo = processstartinfo1
                     process1.Start()

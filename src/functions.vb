@@ -213,11 +213,11 @@ Module functions
         Dim shellobj As IWshRuntimeLibrary.WshShell
         Dim shortcutpath As String
         shellobj = CreateObject("WScript.Shell")
-        Dim pp As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonStartMenu) & "\Programs"
+        Dim programsfolder As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonStartMenu) & "\Programs"
         If startup Then
             shortcutpath = Environment.GetFolderPath(Environment.SpecialFolder.Startup) & "\" & "PelreRo Utilities Manager.lnk"
         Else
-            shortcutpath = pp & "\PelreRo Software" & "\" & descr & ".lnk"
+            shortcutpath = programsfolder & "\PelreRo Software" & "\" & descr & ".lnk"
         End If
         Dim link As IWshRuntimeLibrary.WshShortcut = shellobj.CreateShortcut(shortcutpath)
         link.TargetPath = appexe
