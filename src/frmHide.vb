@@ -17,7 +17,7 @@ Public Class frmHide
     Public linkstat As String = "http://updates.example/devtools/update/status.csv"
     Public downstat As Boolean = False
     Public offlinestat(0) As appver
-    Public s2 As Integer = 0
+    Public offlinecount As Integer = 0
 
     Private Sub frmHide_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
@@ -216,7 +216,7 @@ Public Class frmHide
                 frmUpdChk.linkmain = linkmain
                 frmUpdChk.linkstat = linkstat
 
-                frmUpdChk.s2 = s2
+                frmUpdChk.offlinecount = offlinecount
                 frmUpdChk.programfiles = programfiles
                 frmUpdChk.offlinestat = offlinestat
 
@@ -261,11 +261,11 @@ Public Class frmHide
 
 
     Sub loadappmenu()
-        s2 = 0
+        offlinecount = 0
         ContextMenuStrip1.Items.Clear()
-        s2 = readoffstat(offlinestat, statusfile)
+        offlinecount = readoffstat(offlinestat, statusfile)
 
-        For i As Integer = 1 To (s2 - 1)
+        For i As Integer = 1 To (offlinecount - 1)
             If offlinestat(i).installed Then
                 If (offlinestat(i).path = 0) Then
                     Dim currentapp As ToolStripMenuItem = New ToolStripMenuItem
@@ -281,8 +281,8 @@ Public Class frmHide
         updtimer.Enabled = False
         Dim onlinestat(0) As appver
         Dim onlineavail As Boolean
-        Dim s As Integer = readonstat(onlinestat, linkstat, onlineavail)
-        For i As Integer = 0 To Math.Min(s, s2) - 1
+        Dim onlinecount As Integer = readonstat(onlinestat, linkstat, onlineavail)
+        For i As Integer = 0 To Math.Min(onlinecount, offlinecount) - 1
             If onlinestat(i).version <> offlinestat(i).version And (i = 0 Or offlinestat(i).installed) Then
                 NotifyIcon1.BalloonTipText = "New versions are available: use Check for Updates..."
                 NotifyIcon1.ShowBalloonTip(10000)

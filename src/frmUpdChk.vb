@@ -14,13 +14,13 @@ Public Class frmUpdChk
 
     Public linkmain As String
     Public linkstat As String
-    Public s2 As Integer
+    Public offlinecount As Integer
     Public programfiles As String
 
     Public appavail As Integer
     Public onlinestat(0) As appver
     Public offlinestat() As appver = frmHide.offlinestat
-    Public s As Integer = 0
+    Public onlinecount As Integer = 0
     Public paths(9) As String
     Public onlineaval As Boolean = False
 
@@ -44,7 +44,7 @@ Public Class frmUpdChk
         Dim latestver As String
         Dim newver As String
         Dim i As Integer
-        For i = 0 To s2 - 1
+        For i = 0 To offlinecount - 1
 
             a = offlinestat(i)
             'check only "otherprogram" options
@@ -57,11 +57,11 @@ Public Class frmUpdChk
             End If
         Next
 
-        updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, s2, s2)
+        updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, offlinecount, offlinecount)
         DGV.RowCount = 0
         DGV.Rows.Clear()
 
-        For h = 1 To s2 - 1
+        For h = 1 To offlinecount - 1
             updatelist(onlinestat, offlinestat, onlineaval, h, templist)
             If onlineaval = True Then
                 DGV.Rows.Add(templist)
@@ -73,22 +73,22 @@ Public Class frmUpdChk
     End Sub
 
     Private Sub BTcheck_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTcheck.Click
-        Dim i2 As Integer
+        Dim offlinerecords As Integer
         Dim templist(6) As String
-        i2 = 0
-        s = 0
+        offlinerecords = 0
+        onlinecount = 0
         Lstat.Text = "Search for updates..."
 
         'Read online status
-        s = readonstat(onlinestat, linkstat, onlineaval)        'Online status read into onlinestat(s)
-        i2 = readoffstat(offlinestat, statusfile)
+        onlinecount = readonstat(onlinestat, linkstat, onlineaval)        'Online status read into onlinestat(onlinecount)
+        offlinerecords = readoffstat(offlinestat, statusfile)
 
         If onlineaval = True Then
             Lstat.Text = "Search OK!"
-            updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, s, i2)
+            updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, onlinecount, offlinerecords)
         Else
             Lstat.Text = "Search ERROR!"
-            updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, i2, i2)
+            updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, offlinerecords, offlinerecords)
         End If
 
         'update DGV
@@ -96,7 +96,7 @@ Public Class frmUpdChk
 
         If onlineaval = True Then
             Dim h As Integer
-            For h = 1 To s - 1
+            For h = 1 To onlinecount - 1
                 updatelist(onlinestat, offlinestat, onlineaval, h, templist)
                 DGV.Rows.Add(templist)
             Next
@@ -132,7 +132,7 @@ Public Class frmUpdChk
             'offline stat
             'update DGV
             Dim h As Integer
-            For h = 1 To i2 - 1
+            For h = 1 To offlinerecords - 1
                 updatelist(onlinestat, offlinestat, onlineaval, h, templist)
                 If onlineaval = True Then
                     DGV.Rows.Add(templist)
@@ -219,7 +219,7 @@ Public Class frmUpdChk
         Next
 
         'update status file
-        updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, s2, s2)
+        updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, offlinecount, offlinecount)
         DGV.RowCount = 0
         DGV.Rows.Clear()
         Dim h As Integer
@@ -383,7 +383,7 @@ Public Class frmUpdChk
 
         'reload status
         'check if the version are correctly updated
-        For i = 0 To s2 - 1
+        For i = 0 To offlinecount - 1
             With offlinestat(i)
                 If .path = 0 Then
                     If IO.Directory.Exists(paths(0) & .name) Then
@@ -398,11 +398,11 @@ Public Class frmUpdChk
             End With
         Next
 
-        updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, s2, s2)
+        updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, offlinecount, offlinecount)
         DGV.RowCount = 0
         DGV.Rows.Clear()
 
-        For h = 1 To s2 - 1
+        For h = 1 To offlinecount - 1
             updatelist(onlinestat, offlinestat, onlineaval, h, templist)
             If onlineaval = True Then
                 DGV.Rows.Add(templist)
@@ -428,7 +428,7 @@ Public Class frmUpdChk
             zipfile = OpenZip.FileName
 
             utilityname = Strings.Left(OpenZip.SafeFileName, Len(OpenZip.SafeFileName) - 4)
-            For index = 0 To s2
+            For index = 0 To offlinecount
                 If offlinestat(index).name = utilityname Then
                     appexists = True
                     Exit For
@@ -466,7 +466,7 @@ Public Class frmUpdChk
                 newvers = GetFileInfo(paths(0) & offlinestat(index).name & "\" & offlinestat(index).name & ".exe")
                 offlinestat(index).installed = True
                 offlinestat(index).version = newvers
-                updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, s2, s2)
+                updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, offlinecount, offlinecount)
                 MessageBox.Show("The selected utility are successfully updated.", "Update", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             Else

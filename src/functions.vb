@@ -133,20 +133,20 @@ Module functions
     ''' <param name="offlinestat">Offline info array</param>
     ''' <param name="onlineavail">If is true it works as online update. If false, works as offline update</param>
     ''' <param name="offlinelink">Link to AVAIL.txt file. It must be native offline file (for offline update)</param>
-    ''' <param name="s">Number of available programs (online or offline depending on previous parameter)</param>
-    ''' <param name="s2">Always represents the ammount of programs avaiable offline</param>
+    ''' <param name="count">Number of available programs (online or offline depending on previous parameter)</param>
+    ''' <param name="offlinecount">Always represents the ammount of programs avaiable offline</param>
     ''' <returns></returns>
-    Function updatestatfile(ByVal onlinestat() As appver, ByVal offlinestat() As appver, ByVal onlineavail As Boolean, ByVal offlinelink As String, ByVal s As Integer, ByVal s2 As Integer) As Boolean
+    Function updatestatfile(ByVal onlinestat() As appver, ByVal offlinestat() As appver, ByVal onlineavail As Boolean, ByVal offlinelink As String, ByVal count As Integer, ByVal offlinecount As Integer) As Boolean
         Dim tempFile As String
         Dim tempstat As String = ",0"
         Dim i As Integer
         Dim j As Integer
         Using s1 As StreamWriter = New StreamWriter(offlinelink, False)
             If onlineavail = True Then
-                For i = 0 To s - 1
+                For i = 0 To count - 1
                     tempFile = FormatNumber(onlinestat(i).sn, 0, True, False, False) & "," & onlinestat(i).name
                     tempFile = tempFile & "," & onlinestat(i).version
-                    For j = 0 To s2 - 1
+                    For j = 0 To offlinecount - 1
                         If onlinestat(i).name = offlinestat(j).name Then
                             tempstat = "," & FormatNumber(offlinestat(j).installed, 0, True, False, False)
                             Exit For
@@ -161,7 +161,7 @@ Module functions
                     s1.WriteLine(tempFile)
                 Next i
             Else
-                For i = 0 To s - 1
+                For i = 0 To count - 1
                     tempFile = FormatNumber(offlinestat(i).sn, 0, True, False, False) & "," & offlinestat(i).name
                     tempFile = tempFile & "," & offlinestat(i).version
                     tempFile = tempFile & "," & FormatNumber(offlinestat(i).installed, 0, True, False, False)
