@@ -157,11 +157,11 @@ Public Class frmUpdChk
         Dim i As Integer
 
         For i = 0 To DGV.Rows.Count - 1
-            If DGV.Rows(i).Cells(5).Value.ToString = "1" Then       'Can be updated
+            If DGV.Rows(i).Cells(5).Value.ToString = "1" Then       'Up to date
                 DGV.Rows(i).DefaultCellStyle.BackColor = Color.FromArgb(128, 255, 128)
             ElseIf DGV.Rows(i).Cells(5).Value.ToString = "2" Then   'No update available
                 DGV.Rows(i).DefaultCellStyle.BackColor = Color.FromArgb(190, 190, 190)
-            Else                                                    'Not installed
+            Else                                                    'Not installed, or another version available
                 DGV.Rows(i).DefaultCellStyle.BackColor = Color.FromArgb(255, 255, 128)
             End If
         Next

@@ -67,7 +67,7 @@ Module functions
             readonstat = b
         Else
             onlineavail = False
-            readonstat = False
+            readonstat = 0
         End If
     End Function
     ''' <summary>
@@ -123,7 +123,7 @@ Module functions
         If b > 1 Then
             readoffstat = b
         Else
-            readoffstat = False
+            readoffstat = 0
         End If
     End Function
     ''' <summary>
@@ -132,7 +132,7 @@ Module functions
     ''' <param name="onlinestat">Online info array</param>
     ''' <param name="offlinestat">Offline info array</param>
     ''' <param name="onlineavail">If is true it works as online update. If false, works as offline update</param>
-    ''' <param name="offlinelink">Link to AVAIL.txt file. It must be native offline file (for offline update)</param>
+    ''' <param name="offlinelink">Link to the status.csv file. It must be native offline file (for offline update)</param>
     ''' <param name="count">Number of available programs (online or offline depending on previous parameter)</param>
     ''' <param name="offlinecount">Always represents the ammount of programs avaiable offline</param>
     ''' <returns></returns>
