@@ -271,25 +271,25 @@ Public Class frmUpdChk
                         ' Define a Stream object to download from source.  
                         Using myStream As System.IO.Stream = MyClient.OpenRead(url)
 
-                        ' Use a BinaryReader to read   
-                        ' from source stream.  
-                        Dim reader As BinaryReader = New BinaryReader(myStream)
+                            ' Use a BinaryReader to read   
+                            ' from source stream.  
+                            Dim reader As BinaryReader = New BinaryReader(myStream)
 
-                        ' Read from source stream until the end of the stream is reached.  
-                        While reader.PeekChar() <= -1
+                            ' Read from source stream until the end of the stream is reached.  
+                            While reader.PeekChar() <= -1
 
-                            ' BinaryWriter has output stream to file   
-                            ' that has been created above. Write out   
-                            ' the byte we just read from the input   
-                            ' stream.  
-                            binaryWrite.Write(reader.ReadByte())
+                                ' BinaryWriter has output stream to file   
+                                ' that has been created above. Write out   
+                                ' the byte we just read from the input   
+                                ' stream.  
+                                binaryWrite.Write(reader.ReadByte())
 
-                        End While
-                        ' Close Stream object when done.  
-                        myStream.Close()
+                            End While
+                            ' Close Stream object when done.  
+                            myStream.Close()
 
-                        ' Close source stream reader object.  
-                        reader.Close()
+                            ' Close source stream reader object.  
+                            reader.Close()
                         End Using
 
                     End Using
@@ -338,32 +338,32 @@ Public Class frmUpdChk
 
                         'remove zip file
                         File.Delete(zipout)
-                    'reload status
-                    'check if the version are correctly updated
-                    newver = onlinestat(i + 1).version
-                    filever = GetFileInfo(paths(0) & offlinestat(i + 1).name & "\" & offlinestat(i + 1).name & ".exe")
+                        'reload status
+                        'check if the version are correctly updated
+                        newver = onlinestat(i + 1).version
+                        filever = GetFileInfo(paths(0) & offlinestat(i + 1).name & "\" & offlinestat(i + 1).name & ".exe")
 
-                    If newver <> filever And filever <> "Error" Then
-                        Dim w As String = filever
-                        Dim i2, i1 As Integer
-                        i2 = 0
-                        Do
-                            i1 = InStr(w, ".")
-                            Dim newNum As String = ""
-                            If i1 <> 0 Then
-                                newNum = Strings.Left(w, i1 - 1)
-                                w = Mid(w, i1 + 1)
-                            Else
-                                newNum = w
-                            End If
-                            offlinestat(i + 1).version = If(i2 = 0, newNum, offlinestat(i + 1).version & "." & newNum)
-                            i2 += 1
-                        Loop Until i2 > 3 Or i1 = 0
-                    Else
-                        offlinestat(i + 1).version = onlinestat(i + 1).version
-                    End If
-                    offlinestat(i + 1).installed = True
-                    offlinestat(i + 1).path = onlinestat(i + 1).path
+                        If newver <> filever And filever <> "Error" Then
+                            Dim w As String = filever
+                            Dim i2, i1 As Integer
+                            i2 = 0
+                            Do
+                                i1 = InStr(w, ".")
+                                Dim newNum As String = ""
+                                If i1 <> 0 Then
+                                    newNum = Strings.Left(w, i1 - 1)
+                                    w = Mid(w, i1 + 1)
+                                Else
+                                    newNum = w
+                                End If
+                                offlinestat(i + 1).version = If(i2 = 0, newNum, offlinestat(i + 1).version & "." & newNum)
+                                i2 += 1
+                            Loop Until i2 > 3 Or i1 = 0
+                        Else
+                            offlinestat(i + 1).version = onlinestat(i + 1).version
+                        End If
+                        offlinestat(i + 1).installed = True
+                        offlinestat(i + 1).path = onlinestat(i + 1).path
                     End If
 
                 Else
@@ -462,12 +462,12 @@ Public Class frmUpdChk
                         CreateShortCut(pathinst & offlinestat(index).name & ".exe", False, offlinestat(index).descr)
                     End If
 
-                'reload status
-                newvers = GetFileInfo(paths(0) & offlinestat(index).name & "\" & offlinestat(index).name & ".exe")
-                offlinestat(index).installed = True
-                offlinestat(index).version = newvers
-                updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, offlinecount, offlinecount)
-                MessageBox.Show("The selected utility are successfully updated.", "Update", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    'reload status
+                    newvers = GetFileInfo(paths(0) & offlinestat(index).name & "\" & offlinestat(index).name & ".exe")
+                    offlinestat(index).installed = True
+                    offlinestat(index).version = newvers
+                    updatestatfile(onlinestat, offlinestat, onlineaval, statusfile, offlinecount, offlinecount)
+                    MessageBox.Show("The selected utility are successfully updated.", "Update", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             Else
                 MessageBox.Show("The selected ZIP are not recognised as a known utility.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)

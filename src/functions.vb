@@ -22,39 +22,39 @@ Module functions
         Try
             Dim reqstat As WebRequest = WebRequest.Create(onlinelink)
             Using ores As WebResponse = reqstat.GetResponse()
-            sd = ores.GetResponseStream()
-            s = New StreamReader(sd)
-            Do
-                templine = s.ReadLine
-                For t = 0 To 6
-                    a = InStr(templine, ",")
-                    tempst = ""
-                    If a <> 0 Then
-                        tempst = Left(templine, a - 1)
-                        templine = Mid(templine, a + 1)
-                    Else
-                        tempst = templine
-                    End If
-                    Select Case t
-                        Case Is = 0
-                            onlinestat(b).sn = CInt(tempst)
-                        Case Is = 1
-                            onlinestat(b).name = tempst
-                        Case Is = 2
-                            onlinestat(b).version = tempst
-                        Case Is = 3
-                            onlinestat(b).installed = CBool(tempst)
-                        Case Is = 4
-                            onlinestat(b).path = tempst
-                        Case Is = 5
-                            onlinestat(b).isObsolete = CBool(tempst)
-                        Case Is = 6
-                            onlinestat(b).descr = tempst
-                    End Select
-                Next
-                b = b + 1
-                ReDim Preserve onlinestat(b)
-            Loop Until s.EndOfStream = True
+                sd = ores.GetResponseStream()
+                s = New StreamReader(sd)
+                Do
+                    templine = s.ReadLine
+                    For t = 0 To 6
+                        a = InStr(templine, ",")
+                        tempst = ""
+                        If a <> 0 Then
+                            tempst = Left(templine, a - 1)
+                            templine = Mid(templine, a + 1)
+                        Else
+                            tempst = templine
+                        End If
+                        Select Case t
+                            Case Is = 0
+                                onlinestat(b).sn = CInt(tempst)
+                            Case Is = 1
+                                onlinestat(b).name = tempst
+                            Case Is = 2
+                                onlinestat(b).version = tempst
+                            Case Is = 3
+                                onlinestat(b).installed = CBool(tempst)
+                            Case Is = 4
+                                onlinestat(b).path = tempst
+                            Case Is = 5
+                                onlinestat(b).isObsolete = CBool(tempst)
+                            Case Is = 6
+                                onlinestat(b).descr = tempst
+                        End Select
+                    Next
+                    b = b + 1
+                    ReDim Preserve onlinestat(b)
+                Loop Until s.EndOfStream = True
             End Using
         Catch ex As Exception
             b = 0
@@ -244,12 +244,12 @@ Module functions
             Using bw As New BinaryWriter(fstr)
                 Dim client = New WebClient
                 Using strm = client.OpenRead(applink)
-                Dim br = New BinaryReader(strm)
-                While br.PeekChar <= -1
-                    bw.Write(br.ReadByte())
-                End While
-                strm.Close()
-                br.Close()
+                    Dim br = New BinaryReader(strm)
+                    While br.PeekChar <= -1
+                        bw.Write(br.ReadByte())
+                    End While
+                    strm.Close()
+                    br.Close()
                 End Using
             End Using
             downloadapp = True
