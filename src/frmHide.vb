@@ -163,8 +163,8 @@ Public Class frmHide
 
     Private Sub ContextMenuStrip1_ItemClicked(sender As Object, e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ContextMenuStrip1.ItemClicked
 
-        Dim pri As ProcessStartInfo = New ProcessStartInfo
-        Dim prp As Process = New Process
+        Dim startinfo As ProcessStartInfo = New ProcessStartInfo
+        Dim utilityprocess As Process = New Process
         Dim clicked As String = e.ClickedItem.Name
 
         Select Case clicked
@@ -251,11 +251,11 @@ Public Class frmHide
                 Me.Close()
 
             Case Else
-                pri.FileName = homepath & "\" & e.ClickedItem.Name & "\" & e.ClickedItem.Name & ".exe"
-                pri.WorkingDirectory = homepath & "\" & e.ClickedItem.Name
-                pri.UseShellExecute = True
-                prp.StartInfo = pri
-                prp.Start()
+                startinfo.FileName = homepath & "\" & e.ClickedItem.Name & "\" & e.ClickedItem.Name & ".exe"
+                startinfo.WorkingDirectory = homepath & "\" & e.ClickedItem.Name
+                startinfo.UseShellExecute = True
+                utilityprocess.StartInfo = startinfo
+                utilityprocess.Start()
         End Select
     End Sub
 
